@@ -16,10 +16,10 @@ Public Class Counter
     Private ReadOnly errors As New Queue(Of String)
     Private eventStatus As Integer
     Private fallTime As Boolean
-    ' Start (1) and stop (2) levels: a percent of peak with auto on, else volts.
-    Private ReadOnly autoLevel() As Boolean = {False, True, True}
-    Private ReadOnly relativeLevel() As Double = {0, 50, 50}
-    Private ReadOnly absoluteLevel() As Double = {0, 0, 0}
+    ' Start (0) and stop (1) levels: a percent of peak with auto on, else volts.
+    Private ReadOnly autoLevel() As Boolean = {True, True}
+    Private ReadOnly relativeLevel() As Double = {50, 50}
+    Private ReadOnly absoluteLevel() As Double = {0, 0}
     Private measured As Boolean
     Private lastTime As Double
 
@@ -99,9 +99,9 @@ Public Class Counter
         End Select
     End Sub
 
-    ' 1 for EVENt1 (start), 2 for EVENt2 (stop).
+    ' 0 for EVENt1 (start), 1 for EVENt2 (stop).
     Private Shared Function EventOf(ByVal header As String) As Integer
-        Return CInt(header.Substring("SENSE:EVENT".Length, 1))
+        Return CInt(header.Substring("SENSE:EVENT".Length, 1)) - 1
     End Function
 
     ' Measures the selected edge from the start level to the stop level. A level outside the
@@ -109,12 +109,12 @@ Public Class Counter
     Private Sub Initiate()
         Dim peak As Double = Val(Setting("COUNTER_PEAK", "5"))
         Dim edgeTime As Double = Val(If(fallTime, Setting("COUNTER_FALL", "2E-07"), Setting("COUNTER_RISE", "1E-07")))
-        Dim levels(2) As Double
-        For n As Integer = 1 To 2
+        Dim levels(1) As Double
+        For n As Integer = 0 To 1
             levels(n) = If(autoLevel(n), relativeLevel(n) / 100 * peak, absoluteLevel(n))
         Next
-        measured = levels(1) >= 0 And levels(1) <= peak And levels(2) >= 0 And levels(2) <= peak
-        If measured Then lastTime = Math.Abs(levels(2) - levels(1)) / peak * edgeTime
+        measured = levels(0) >= 0 And levels(0) <= peak And levels(1) >= 0 And levels(1) <= peak
+        If measured Then lastTime = Math.Abs(levels(1) - levels(0)) / peak * edgeTime
     End Sub
 
 End Class
