@@ -50,8 +50,9 @@ Public Module visa32
     End Function
 
     Public Function viWrite(ByVal vi As Integer, ByVal buf As String, ByVal count As Integer, ByRef retCount As Integer) As Integer
-        If DeviceOf(vi) Is Nothing Then Return VI_ERROR_INV_OBJECT
-        DeviceOf(vi).Write(Left(buf, count))
+        Dim device As Counter = DeviceOf(vi)
+        If device Is Nothing Then Return VI_ERROR_INV_OBJECT
+        device.Write(Left(buf, count))
         retCount = count
         Return 0
     End Function
@@ -59,8 +60,9 @@ Public Module visa32
     ' Puts the instrument's next reply at the start of buf; waits the session's timeout when
     ' the instrument has nothing to send.
     Public Function viRead(ByVal vi As Integer, ByRef buf As String, ByVal count As Integer, ByRef retCount As Integer) As Integer
-        If DeviceOf(vi) Is Nothing Then Return VI_ERROR_INV_OBJECT
-        Dim reply As String = DeviceOf(vi).Read()
+        Dim device As Counter = DeviceOf(vi)
+        If device Is Nothing Then Return VI_ERROR_INV_OBJECT
+        Dim reply As String = device.Read()
         retCount = 0
         If reply Is Nothing Then
             Threading.Thread.Sleep(sessions(vi).Timeout)
@@ -73,8 +75,9 @@ Public Module visa32
     End Function
 
     Public Function viClear(ByVal vi As Integer) As Integer
-        If DeviceOf(vi) Is Nothing Then Return VI_ERROR_INV_OBJECT
-        DeviceOf(vi).Clear()
+        Dim device As Counter = DeviceOf(vi)
+        If device Is Nothing Then Return VI_ERROR_INV_OBJECT
+        device.Clear()
         Return 0
     End Function
 
