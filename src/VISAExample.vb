@@ -424,7 +424,7 @@ Public Class VISAExample
     ' on where the error occurred (e.g. calling function name).
     Private Sub Check_Error(ByVal msg As String)
 
-        Dim error_num As Integer, error_msg As String, errfound As Integer
+        Dim error_num As Integer, error_msg As String, errfound As Integer, error_text As String
 
         Try
 
@@ -436,10 +436,10 @@ Public Class VISAExample
             errfound = 0
             Do While error_num <> 0
                 errfound = 1
-                msg = "Error in: " & msg & Chr(10)
-                msg = msg + "Error Number: " & Str(error_num) & Chr(10)
-                msg = msg + "Error Message: " & error_msg
-                MsgBox(msg)
+                error_text = "Error in: " & msg & Chr(10)
+                error_text = error_text + "Error Number: " & Str(error_num) & Chr(10)
+                error_text = error_text + "Error Message: " & error_msg
+                MsgBox(error_text)
                 SendCmd("SYSTem:ERRor?")
                 error_msg = GetData()
                 error_num = Val(error_msg)
